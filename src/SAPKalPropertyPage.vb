@@ -115,13 +115,17 @@ Public Class SAPKalPropertyPage
 
   Private Sub SAPKalPropertyPage_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
     Dim mi As MethodInfo
+    Dim oleObject As Type
 
-    ' This depends on a non-public type inside System.Windows.Forms existing under this exact
-    ' name.
-    mi = GetType(System.Windows.Forms.UserControl).Assembly.GetType("System.Windows.Forms.UnsafeNativeMethods+IOleObject").GetMethod("GetClientSite")
+    ' The site comes through a non-public type inside System.Windows.Forms. Where no type has this
+    ' name (Mono), the page has no site, as in the stand-alone dialog.
+    oleObject = GetType(System.Windows.Forms.UserControl).Assembly.GetType("System.Windows.Forms.UnsafeNativeMethods+IOleObject")
+    If oleObject IsNot Nothing Then
+      mi = oleObject.GetMethod("GetClientSite")
 
-    ' TryCast gives Nothing when the client site is not a PropertyPageSite.
-    Me.m_site = TryCast(mi.Invoke(Me, Nothing), PropertyPageSite)
+      ' TryCast gives Nothing when the client site is not a PropertyPageSite.
+      Me.m_site = TryCast(mi.Invoke(Me, Nothing), PropertyPageSite)
+    End If
     Me.m_settings = New Settings()
     If Not m_settings Is Nothing Then
       Me.chkOnStart.Checked = Me.m_settings.onStartup

@@ -168,6 +168,11 @@ Public Class ThisAddInCode
                 m_SyncToolsButton.BeginGroup = True
                 m_SyncToolsButton.Caption = m_resmanager.GetString(RESKEY_SYNCTOOLSMENU_CAPTION)
 
+                m_OptionsToolsButton = cbTool.Controls.Add
+                m_OptionsToolsButton.Tag = TAG_CALSYNC_OPTIONS_BUTTON
+                m_OptionsToolsButton.Style = MsoButtonStyle.msoButtonCaption
+                m_OptionsToolsButton.Caption = m_resmanager.GetString(RESKEY_OPTIONSTOOLSMENU_CAPTION)
+
             End If
         Catch ex As Exception
             utils.Log(LogLevel.ERR, "AddIn.AddCalSyncCommandButtons: " & ex.Message)
