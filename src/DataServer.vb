@@ -36,27 +36,38 @@ Public Class DataServer
     ''' A failed connection is logged and the next client is waited for.
     ''' </summary>
     Private Shared Sub Serve()
+        Dim pipe As NamedPipeServerStream = Nothing
         Do
+            Dim client As NamedPipeServerStream = Nothing
             Try
-                Using pipe As New NamedPipeServerStream(PipeName, PipeDirection.InOut)
-                    pipe.WaitForConnection()
-                    Dim reader As New StreamReader(pipe)
-                    Dim writer As New StreamWriter(pipe)
-                    writer.AutoFlush = True
-                    Dim request As String = reader.ReadLine()
-                    Do While request IsNot Nothing
-                        Answer(request, writer)
-                        request = reader.ReadLine()
-                    Loop
-                End Using
+                client = If(pipe, OpenPipe())
+                pipe = Nothing
+                client.WaitForConnection()
+                ' The next client's pipe is opened before this one closes, so that a client that
+                ' connects meanwhile waits for its turn instead of being turned away.
+                pipe = OpenPipe()
+                Dim reader As New StreamReader(client)
+                Dim writer As New StreamWriter(client)
+                writer.AutoFlush = True
+                Dim request As String = reader.ReadLine()
+                Do While request IsNot Nothing
+                    Answer(request, writer)
+                    request = reader.ReadLine()
+                Loop
             Catch ex As ThreadAbortException
                 ' The add-in's process is ending.
                 Exit Do
             Catch ex As Exception
                 utils.sapError(ex, CLASS_NAME, "Serve")
+            Finally
+                If client IsNot Nothing Then client.Dispose()
             End Try
         Loop
     End Sub
+
+    Private Shared Function OpenPipe() As NamedPipeServerStream
+        Return New NamedPipeServerStream(PipeName, PipeDirection.InOut, NamedPipeServerStream.MaxAllowedServerInstances)
+    End Function
 
     Private Shared Sub Answer(ByVal request As String, ByVal writer As StreamWriter)
         Dim key As String = request.Split(" "c)(0)
