@@ -98,6 +98,7 @@ Public Class AddInTests
                        Press(dialog, "OK")
                    End Sub)
         Assert.Equal("Calendar Sync", title)
+        Assert.Equal(title, New SAPKalPropertyPage().Caption)
         Assert.Equal({True, False, False, True}, shown)
         Assert.False(New Settings().showActionButtons)
         Assert.Empty(host.Buttons())
