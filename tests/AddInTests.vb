@@ -156,24 +156,14 @@ Public Class AddInTests
         Dim id As String = host.Application.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items(1).EntryID
         Using pipe As New NamedPipeClientStream(".", DataServer.PipeName, PipeDirection.InOut)
             pipe.Connect(5000)
-            Dim reader As New StreamReader(pipe), writer As New StreamWriter(pipe) With {.AutoFlush = True}
-            Dim ask = Function(request As String)
-                          writer.WriteLine(request)
-                          Dim answer As New List(Of String)
-                          Dim line = reader.ReadLine()
-                          Do While line <> ""
-                              answer.Add(line)
-                              line = reader.ReadLine()
-                          Loop
-                          Return answer
-                      End Function
-            Assert.Equal({"EntryID " & id}, ask("Items"))
-            Dim fields = ask("EntryID " & id)
+            Dim server As New SyncClient.DataServerConnection(pipe)
+            Assert.Equal({"EntryID " & id}, server.Ask("Items"))
+            Dim fields = server.Ask("EntryID " & id)
             Assert.Equal({"EntryID " & id, "Subject Meeting"}, fields.Take(2))
             Assert.Equal({"Start", "End", "Location"}, fields.Skip(2).Select(Function(f) f.Split(" "c)(0)))
-            Assert.Empty(ask("EntryID 0000"))
-            Assert.Empty(ask("Nonsense"))
-            Assert.Equal(5, ask("EntryID " & id).Count)
+            Assert.Empty(server.Ask("EntryID 0000"))
+            Assert.Empty(server.Ask("Nonsense"))
+            Assert.Equal(5, server.Ask("EntryID " & id).Count)
         End Using
     End Sub
 

@@ -5,7 +5,7 @@
 Imports System.IO
 Imports System.IO.Pipes
 
-Module SyncClient
+Public Module SyncClient
     Sub Main(ByVal args() As String)
         Dim action As String = "", tempFile As String = Nothing, pipeName As String = Nothing
         For Each arg In args
