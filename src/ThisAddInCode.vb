@@ -523,10 +523,10 @@ Public Class ThisAddInCode
     Private Shared Function itemDeleted(ByRef EntryId As String) As Boolean
         ' Any error from GetItemFromID counts as deleted, including an ID that no longer resolves
         ' and a missing namespace, so this returns True rather than raising.
-        On Error GoTo dev0_Exit
-        Dim AppItem As Object = m_ns.GetItemFromID(EntryId)
+        On Error GoTo Deleted
+        m_ns.GetItemFromID(EntryId)
         Return False
-dev0_Exit:
+Deleted:
         Return True
     End Function
     Public Shared Sub CallClient(ByVal strAction As String)
