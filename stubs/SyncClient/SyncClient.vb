@@ -29,7 +29,7 @@ Public Module SyncClient
                     report = "store " & Value(lines, "StoreID") & ", " & server.Describe(Value(lines, "EntryID"))
                 Else
                     Dim ids = server.Ask("Items")
-                    report = "calendar, " & ids.Count & " items: " & String.Join("; ", ids.Select(Function(id) server.Describe(Mid(id, 9))))
+                    report = "calendar, " & ids.Count & " items: " & String.Join("; ", ids.Select(Function(id) server.Describe(Value({id}, "EntryID"))))
                 End If
             End Using
         Catch ex As Exception
